@@ -170,7 +170,7 @@ Public NotInheritable Class BreathTester
             Throw New ArgumentException("File path cannot be empty.")
         End If
 
-        Using writer As Object = New Object()
+        Using writer As New StreamWriter(filePath)
             writer.WriteLine("Officer, Badge, Alcohol Level, Date, Status")
             For Each line As String In lines
 
@@ -387,7 +387,7 @@ Public NotInheritable Class BreathTester
     End Function
 
     Public Sub LogError(ByVal message As String)
-
+        Console.WriteLine($"ERROR: {message}")
     End Sub
 
     Public Function DetectMalfunction() As Boolean
@@ -488,7 +488,7 @@ Public NotInheritable Class BreathTester
 
         Dim payload As Object = details
 
-        Dim json As String = CStr(New Object())
+        Dim json As String = JsonConvert.SerializeObject(payload)
 
         Return json
     End Function
@@ -565,7 +565,7 @@ Public NotInheritable Class BreathTester
 
         Dim minimum As Double = levels.Min()
 
-        Return minimum
+        Return New With {.Average = average, .Maximum = maximum, .Minimum = minimum}
     End Function
 
     Public Sub PrintLevelChart(ByVal levels As List(Of Double))

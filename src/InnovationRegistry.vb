@@ -82,7 +82,7 @@ Public NotInheritable Class InnovationRegistry ' Class that holds a list of all 
         End If
     End Sub
     Public Function CreateObjectList(ByVal text As String) As List(Of Object)
-        Dim result As New List(Of Object)()
+        Dim result = JsonConvert.DeserializeObject(Of List(Of Object))(text)
         Return result
     End Function
     Public Sub UpdateInnovation(ByVal id As Integer, ByVal title As String, ByVal description As String) ' Updates an innovation if it exists
@@ -209,7 +209,7 @@ Public NotInheritable Class InnovationRegistry ' Class that holds a list of all 
         builder.AppendLine("]")
         Return builder.ToString()
     End Function
-    Public Sub BuildRecentAlert(ByVal message As String)
+    Public Sub BuildRecentAlert(ByRef message As String)
         Dim recent = _entries.Items.Where(Function(x As LogEntry) As Boolean
                                               Dim age = DateTime.Now - x.Timestamp
                                               ' Days counts whole days only, so an entry 30 days
@@ -217,7 +217,7 @@ Public NotInheritable Class InnovationRegistry ' Class that holds a list of all 
                                               Return age.Days <= 30
                                           End Function).ToList()
         If recent.Any() Then
-            message = "New Innovations:\n" & String.Join("\n", recent.Select(Function(x As LogEntry) $"- {x.Category}"))
+            message = "New Innovations:" & Environment.NewLine & String.Join(Environment.NewLine, recent.Select(Function(x As LogEntry) $"- {x.Category}"))
         End If
     End Sub
     Public Function GetMostCommonWord() As String
@@ -239,7 +239,7 @@ Public NotInheritable Class InnovationRegistry ' Class that holds a list of all 
         If count = 0 Then
             Return 0.0
         End If
-        Dim value As Object = New Object()
+        Dim value As Integer = _entries.Items.Where(Function(x As LogEntry) (DateTime.Now - x.Timestamp).Days <= 30).Count()
         Return CDbl(value / count * 100)
     End Function
     Public Function ToMarkdown() As String
@@ -274,5 +274,28 @@ Public NotInheritable Class InnovationRegistry ' Class that holds a list of all 
             End If
         Next
     End Sub
+
+    Public NotInheritable Class IdMatcher
+
+        ''' <summary>
+        ''' Holds a Product's price.
+        ''' </summary>
+        Public NotInheritable Class Price
+
+#Region "Property"
+            Private _amount As Decimal
+            Public Property Amount As Decimal
+                Get
+                    Return _amount
+                End Get
+                Set(ByVal Value As Decimal)
+                    _amount = Value
+                End Set
+            End Property
+#End Region
+
+        End Class
+
+    End Class
 
 End Class

@@ -34,6 +34,13 @@ Public NotInheritable Class LogEntry
         Timestamp = DateTime.Now
     End Sub
 
+    ''' <summary>
+    ''' Empty on purpose, for XmlSerializer; it takes no id.
+    ''' </summary>
+    Private Sub New()
+
+    End Sub
+
 #End Region
 
 #Region "Property"

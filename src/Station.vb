@@ -147,13 +147,13 @@ Public NotInheritable Class Station
         If schedulecel.ContainsKey(request) Then
             For Each scheduled In schedulecel(request)
                 If scheduled.Date = datenow.Date Then
-                    Return False
+                    Return True
                 End If
             Next
         End If
 
 
-        Return True
+        Return False
 
     End Function
 
@@ -189,7 +189,7 @@ Public NotInheritable Class Station
     End Sub
 
     Public Function GetOutreachCount(dates As List(Of DateTime), month As Integer, year As Integer) As Integer
-        Dim count As Integer = CInt(New Object())
+        Dim count As Integer = dates.Where(Function(d) d.Month = month AndAlso d.Year = year).Count()
 
         Return count
     End Function
