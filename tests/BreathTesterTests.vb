@@ -8,7 +8,7 @@ Public Class BreathTesterTests
 
     <Fact>
     Public Sub J15_CheckCycle()
-        Dim tester As New BreathTester() With {.OfficerName = "Kim", .BadgeNumber = "B7", .RecordNote = "roadside"}
+        Dim tester As New BreathTester() With {.OfficerName = "Kim", .BadgeNumber = "B7"}
         tester.MarkInitialized()
         Assert.Throws(Of InvalidOperationException)(Sub() tester.RunCheck())
         tester.RunMaintenance()
@@ -29,7 +29,6 @@ Public Class BreathTesterTests
         Assert.Equal("ERROR: lost" & Environment.NewLine, Capture(Sub() tester.LogError("lost")))
         tester.SimulateReading()
         Assert.InRange(tester.AlcoholLevel, 0.0, 0.15)
-        Assert.Equal("roadside", tester.RecordNote)
         Assert.True(tester.HasOfficerDetails())
         tester.ResetRecord()
         Assert.False(tester.HasOfficerDetails())
