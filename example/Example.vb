@@ -16,7 +16,7 @@ Module Example
         Console.WriteLine(station.Describe())
         Console.WriteLine("Open positions: " & station.GetOpenPositions())
 
-        Dim tester As New BreathTester() With {.OfficerName = "Kim", .BadgeNumber = "B7", .CheckDate = DateTime.Now}
+        Dim tester As New BreathTester() With {.OfficerName = "Kim", .BadgeNumber = "B7"}
         tester.SubscribeToResults()
         tester.RunMaintenance()
         tester.RunCheck()

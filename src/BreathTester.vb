@@ -66,6 +66,8 @@ Public NotInheritable Class BreathTester
 
         IsChecked = True
 
+        CheckDate = DateTime.Now
+
         ' True means a pass, at 0.08 or below. If no handler is attached, RaiseEvent does nothing.
         RaiseEvent CheckCompleted(AlcoholLevel <= 0.08)
     End Sub
@@ -249,7 +251,7 @@ Public NotInheritable Class BreathTester
     End Sub
 
     Public Function IsReady() As Boolean
-        Return Status.Equals("Ready", StringComparison.OrdinalIgnoreCase)
+        Return String.Equals(Status, "Ready", StringComparison.OrdinalIgnoreCase)
     End Function
 
     Public Function SummarizeLevels(ByVal levels As List(Of Double)) As String
@@ -418,7 +420,7 @@ Public NotInheritable Class BreathTester
     Friend Shared Function ReverseBytes(ByVal data() As Byte) As Byte()
         If data Is Nothing Then
 
-            Throw New ArgumentNullException("result", "Input byte array cannot be null.")
+            Throw New ArgumentNullException("data", "Input byte array cannot be null.")
         End If
 
         Using stream As New MemoryStream(data.Reverse().ToArray())

@@ -105,10 +105,17 @@ Public NotInheritable Class InnovationRegistry ' Class that holds a list of all 
         Using writer As New StreamWriter(path)
             writer.WriteLine("Id,Title,Description,DateAdded")
             For Each entry In _entries.Items
-                writer.WriteLine($"{entry.Id},{entry.Category},{entry.Message},{entry.Timestamp}")
+                writer.WriteLine($"{entry.Id},{CsvField(entry.Category)},{CsvField(entry.Message)},{entry.Timestamp}")
             Next
         End Using
     End Sub
+    Private Shared Function CsvField(ByVal value As String) As String
+        ' A field holding a comma, quote or line break is quoted, with its quotes doubled.
+        If value Is Nothing OrElse value.IndexOfAny(New Char() {","c, """"c, ControlChars.Cr, ControlChars.Lf}) < 0 Then
+            Return value
+        End If
+        Return """" & value.Replace("""", """""") & """"
+    End Function
     Public Function GetPage(ByVal page As Integer, ByVal pageSize As Integer) As List(Of LogEntry)
         ' Pages are 1-based: page 3 of size 10 skips 20 and takes 10. A page past the end gives an
         ' empty list; page 0 or below gives the first page, because Skip treats a negative count
@@ -204,7 +211,7 @@ Public NotInheritable Class InnovationRegistry ' Class that holds a list of all 
             Dim entry = _entries.Items(i)
             ' Only the last element has no trailing comma. The "o" format writes the round-trip
             ' date form.
-            builder.AppendLine($"  {{""Id"": {entry.Id}, ""Title"": ""{entry.Category}"", ""Description"": ""{entry.Message}"", ""DateAdded"": ""{entry.Timestamp.ToString("o")}""}}{If(i < _entries.Items.Count - 1, ",", "")}")
+            builder.AppendLine($"  {{""Id"": {entry.Id}, ""Title"": {JsonConvert.ToString(entry.Category)}, ""Description"": {JsonConvert.ToString(entry.Message)}, ""DateAdded"": ""{entry.Timestamp.ToString("o")}""}}{If(i < _entries.Items.Count - 1, ",", "")}")
         Next
         builder.AppendLine("]")
         Return builder.ToString()

@@ -9,17 +9,19 @@ Public Class BreathTesterTests
     <Fact>
     Public Sub J15_CheckCycle()
         Dim tester As New BreathTester() With {.OfficerName = "Kim", .BadgeNumber = "B7"}
+        Assert.False(tester.IsReady())
+        Assert.Throws(Of InvalidOperationException)(Sub() tester.CheckKitOperational())
         tester.MarkInitialized()
         Assert.Throws(Of InvalidOperationException)(Sub() tester.RunCheck())
         tester.RunMaintenance()
         Assert.True(tester.IsReady())
         Assert.Equal("Safety check passed. Proceeding with operation." & Environment.NewLine, Capture(Sub() tester.CheckKitOperational()))
         tester.SubscribeToResults()
+        Dim before = DateTime.Now
         Dim output = Capture(Sub() tester.RunCheck())
+        Assert.InRange(tester.GetCheckDate(), before, DateTime.Now)
         Assert.Equal(If(tester.AlcoholLevel <= 0.08, "Check completed successfully.", "Check failed. Further action required.") & Environment.NewLine, output)
         Assert.Equal("Checked", tester.GetCheckStatus())
-        tester.CheckDate = New DateTime(2026, 1, 2)
-        Assert.Equal(New DateTime(2026, 1, 2), tester.GetCheckDate())
         Assert.True(tester.ClearCheck())
         Assert.Equal("Initialized", tester.Status)
         Assert.Equal(DateTime.MinValue, tester.GetCheckDate())

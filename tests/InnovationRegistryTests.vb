@@ -33,14 +33,14 @@ Public Class InnovationRegistryTests
 
     <Fact>
     Public Sub J5_ListsAndReports()
-        Dim registry = NewRegistry("Drone", "Aerial view")
+        Dim registry = NewRegistry("Drone", "Aerial ""view"" C:\x")
         Dim line = registry.Items(0).FormatLine()
         Assert.Equal(line & Environment.NewLine, Capture(Sub() registry.PrintAll()))
         Assert.Equal(line, registry.ToText())
         Assert.StartsWith($"ID: {registry.Items(0).Id}, Title: Drone", registry.BuildReport())
         Assert.Contains("## Total Innovations: 1", registry.ToMarkdown())
         Assert.Contains("Latest Innovation: Drone", Capture(Sub() registry.PrintSummary()))
-        Assert.Equal("Aerial view", JArray.Parse(registry.ToJson())(0)("Description").ToString())
+        Assert.Equal("Aerial ""view"" C:\x", JArray.Parse(registry.ToJson())(0)("Description").ToString())
     End Sub
 
     <Fact>
@@ -48,15 +48,17 @@ Public Class InnovationRegistryTests
         Dim folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
         Directory.CreateDirectory(folder)
         Dim input = Path.Combine(folder, "in.txt")
-        File.WriteAllLines(input, {"Drone|Aerial view|extra", "no pipe here", "Hose|Longer reach"})
+        File.WriteAllLines(input, {"Drone|Aerial view|extra", "no pipe here", "Hose, long|Longer reach"})
         Dim registry As New InnovationRegistry()
         registry.LoadFromFile(input)
-        Assert.Equal({"Drone", "Hose"}, registry.Items.Select(Function(x) x.Category))
+        Assert.Equal({"Drone", "Hose, long"}, registry.Items.Select(Function(x) x.Category))
 
         registry.SaveToTextFile(Path.Combine(folder, "out.txt"))
         Assert.Equal(registry.ToText(), String.Join(Environment.NewLine, File.ReadAllLines(Path.Combine(folder, "out.txt"))))
         registry.ExportCsv(Path.Combine(folder, "out.csv"))
-        Assert.Equal("Id,Title,Description,DateAdded", File.ReadAllLines(Path.Combine(folder, "out.csv"))(0))
+        Dim csv = File.ReadAllLines(Path.Combine(folder, "out.csv"))
+        Assert.Equal("Id,Title,Description,DateAdded", csv(0))
+        Assert.StartsWith($"{registry.Items(1).Id},""Hose, long"",Longer reach,", csv(2))
         registry.AppendLog(Path.Combine(folder, "out.log"))
         registry.AppendLog(Path.Combine(folder, "out.log"))
         Assert.Equal(4, File.ReadAllLines(Path.Combine(folder, "out.log")).Length)
