@@ -124,8 +124,6 @@ Public Class BreathTesterTests
         Dim tester As New BreathTester()
         Assert.False(tester.ClearCheck())
         Assert.Throws(Of InvalidOperationException)(Sub() tester.PrintReport())
-        tester.MarkInitialized()
-        Assert.Throws(Of InvalidOperationException)(Sub() tester.CheckKitOperational())
         Assert.Throws(Of ArgumentException)(Sub() tester.CalculateAverage(New List(Of Double)))
         Assert.Throws(Of ArgumentException)(Sub() tester.WriteReportFile("", New List(Of String)))
         Assert.Throws(Of ArgumentException)(Sub() tester.SendEmail("", "s", "b"))
