@@ -11,35 +11,35 @@ Public NotInheritable Class BreathTester
     ''' </summary>
     Public Property RecordOfficer As String
         Get
-            Return _record.k
+            Return _record.Officer
         End Get
         Set(ByVal value As String)
-            _record.k = value
+            _record.Officer = value
         End Set
     End Property
     Public Property CheckDate As Date
         Get
-            Return _record.T
+            Return _record.CheckDate
         End Get
         Set(ByVal value As Date)
-            _record.T = value
+            _record.CheckDate = value
         End Set
     End Property
     Public Property AlcoholLevel As Double
     Public Property IsChecked As Boolean
         Get
-            Return _record.h
+            Return _record.IsChecked
         End Get
         Set(ByVal value As Boolean)
-            _record.h = value
+            _record.IsChecked = value
         End Set
     End Property
     Public Property RecordNote As String
         Get
-            Return _record.C
+            Return _record.Note
         End Get
         Set(ByVal value As String)
-            _record.C = value
+            _record.Note = value
         End Set
     End Property
     Public Property Status As String

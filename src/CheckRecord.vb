@@ -2,49 +2,49 @@ Option Explicit On
 Option Strict Off
 
 ''' <summary>
-''' Holds the stored check of a BreathTester: k is the recording officer, T the check date, h
-''' whether a check is stored and C the note.
+''' Holds the stored check of a BreathTester: the recording officer, the check date, whether a
+''' check is stored and the note.
 ''' </summary>
 Public NotInheritable Class CheckRecord
 
 #Region "Property"
-    Private _k As String
-    Public Property k As String
+    Private _officer As String
+    Public Property Officer As String
         Get
-            Return _k
+            Return _officer
         End Get
         Set(ByVal Value As String)
-            _k = Value
+            _officer = Value
         End Set
     End Property
 
-    Private _t As Date
-    Public Property T As Date
+    Private _checkDate As Date
+    Public Property CheckDate As Date
         Get
-            Return _t
+            Return _checkDate
         End Get
         Set(ByVal Value As Date)
-            _t = Value
+            _checkDate = Value
         End Set
     End Property
 
-    Private _h As Boolean
-    Public Property h As Boolean
+    Private _isChecked As Boolean
+    Public Property IsChecked As Boolean
         Get
-            Return _h
+            Return _isChecked
         End Get
         Set(ByVal Value As Boolean)
-            _h = Value
+            _isChecked = Value
         End Set
     End Property
 
-    Private _c As String
-    Public Property C As String
+    Private _note As String
+    Public Property Note As String
         Get
-            Return _c
+            Return _note
         End Get
         Set(ByVal Value As String)
-            _c = Value
+            _note = Value
         End Set
     End Property
 #End Region
