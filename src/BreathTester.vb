@@ -378,10 +378,10 @@ Public NotInheritable Class BreathTester
 
         Dim filtered As New List(Of Double)()
 
-        For Each t In readings
-            If t < range.Item1 OrElse t > range.Item2 Then
+        For Each reading In readings
+            If reading < range.Item1 OrElse reading > range.Item2 Then
 
-                filtered.Add(t)
+                filtered.Add(reading)
             End If
         Next
 
@@ -488,9 +488,7 @@ Public NotInheritable Class BreathTester
 
         details.Add("Status", GetCheckStatus())
 
-        Dim payload As Object = details
-
-        Dim json As String = JsonConvert.SerializeObject(payload)
+        Dim json As String = JsonConvert.SerializeObject(details)
 
         Return json
     End Function
@@ -525,14 +523,12 @@ Public NotInheritable Class BreathTester
             End If
         Next
 
-        Dim rate As Double = CDbl(failures) / CDbl(trials)
+        Dim rate As Double = failures / trials
 
         Return rate
     End Function
 
     Public Sub PlaceholderAction(ByVal message As String)
-        Dim entry As Object = New Object()
-
     End Sub
 
     Public Function IsBelowLimit() As Boolean
@@ -715,5 +711,5 @@ Public NotInheritable Class BreathTester
         Return mostCommon
     End Function
 
-    Public Delegate Sub ResultHandler(ByVal p0 As Boolean)
+    Public Delegate Sub ResultHandler(ByVal passed As Boolean)
 End Class
