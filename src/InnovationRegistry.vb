@@ -27,9 +27,9 @@ Public NotInheritable Class InnovationRegistry ' Class that holds a list of all 
     End Sub
     Public Function RemoveInnovation(ByVal id As Integer) As Boolean
         Dim found = _entries.Items.FirstOrDefault(Function(x As LogEntry) x.Id = id)
-        ' FirstOrDefault yields Nothing for an unknown id, which fails this test, so False is
-        ' returned and IdChanged is not raised.
-        If TypeOf found Is LogEntry Then
+        ' FirstOrDefault yields Nothing for an unknown id, so False is returned and IdChanged is
+        ' not raised.
+        If found IsNot Nothing Then
             _entries.Items.Remove(found)
             RaiseEvent IdChanged(id)
             Return True
@@ -231,7 +231,7 @@ Public NotInheritable Class InnovationRegistry ' Class that holds a list of all 
         ' Words are case-sensitive. On a tie the word seen first wins, because GroupBy keeps
         ' first-seen order and the sort keeps ties in that order.
         Dim top = _entries.Items.SelectMany(Function(x As LogEntry) x.Message.Split(New Char() {" "c})).GroupBy(Function(word As String) word).OrderByDescending(Function(g As IGrouping(Of String, String)) g.Count()).FirstOrDefault()
-        Return If(TypeOf top Is IGrouping(Of String, String), top.Key, Nothing)
+        Return If(top IsNot Nothing, top.Key, Nothing)
     End Function
     Public Sub SaveXml(ByVal path As String) ' Serializes the innovations into a xml file.
         Dim serializer As New XmlSerializer(GetType(List(Of LogEntry)))
@@ -247,7 +247,7 @@ Public NotInheritable Class InnovationRegistry ' Class that holds a list of all 
             Return 0.0
         End If
         Dim value As Integer = _entries.Items.Where(Function(x As LogEntry) (DateTime.Now - x.Timestamp).Days <= 30).Count()
-        Return CDbl(value / count * 100)
+        Return value / count * 100
     End Function
     Public Function ToMarkdown() As String
         Dim builder As New StringBuilder()
