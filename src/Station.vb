@@ -21,21 +21,21 @@ Public NotInheritable Class Station
     End Sub
 
     ' Method to raise the Notified event
-    Public Sub AssignFirefighter(p0 As String) ' Firefighter assigned
+    Public Sub AssignFirefighter(firefighterName As String) ' Firefighter assigned
         ' The count only rises while below Capacity, and Notified is raised only on that path. A
         ' Capacity of 0 or less refuses every assignment.
         If FirefighterCount < Capacity Then
             FirefighterCount += 1
-            Console.WriteLine("Firefighter " & p0 & " assigned to " & Location)
+            Console.WriteLine("Firefighter " & firefighterName & " assigned to " & Location)
             ' Handlers receive only the name, not the station or the new count.
-            RaiseEvent Notified(p0)
+            RaiseEvent Notified(firefighterName)
         Else
-            Console.WriteLine("Cannot assign " & p0 & ". Capacity reached.")
+            Console.WriteLine("Cannot assign " & firefighterName & ". Capacity reached.")
         End If
     End Sub
 
-    Public Sub RespondToEmergency(p0 As String)
-        Console.WriteLine("Responding to " & p0 & " at " & Address)
+    Public Sub RespondToEmergency(emergency As String)
+        Console.WriteLine("Responding to " & emergency & " at " & Address)
     End Sub
 
     Public Sub ReleaseFirefighter(firefighterName As String)
@@ -94,36 +94,36 @@ Public NotInheritable Class Station
     Public Async Function GetMonthlyReportAsync() As Task(Of String)
         ' Simulating an asynchronous task
         Await Task.Delay(1000)
-        Dim re = "Emergency responses in the last month: 50"
-        Console.WriteLine(re)
-        Return re
+        Dim report = "Emergency responses in the last month: 50"
+        Console.WriteLine(report)
+        Return report
     End Function
 
-    Public Sub LogAlert(point As String)
+    Public Sub LogAlert(message As String)
         ' The format is fixed and uses 24-hour time, so these alert lines sort by time as text,
         ' unlike the culture-dependent dates elsewhere.
         Dim timestamp As IConvertible = DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss")
-        Dim prevLine = $"[{TryCast(timestamp, String)}] ALERT: {point}"
-        Console.WriteLine(TryCast(prevLine, String))
+        Dim alert = $"[{TryCast(timestamp, String)}] ALERT: {message}"
+        Console.WriteLine(TryCast(alert, String))
     End Sub
 
-    Public Function CalculateAverageResponseTime(response As List(Of TimeSpan)) As TimeSpan
+    Public Function CalculateAverageResponseTime(responseTimes As List(Of TimeSpan)) As TimeSpan
         ' An empty list returns zero instead of dividing by a count of 0.
-        If response.Count = 0 Then Return TimeSpan.Zero
+        If responseTimes.Count = 0 Then Return TimeSpan.Zero
 
         ' The "/" gives a Double and CLng rounds to the nearest tick, with halves going to the
         ' even tick. For example, 1 min and 2 min average to 1 min 30 s. Add throws
         ' OverflowException if the running sum passes TimeSpan.MaxValue.
-        Return TimeSpan.FromTicks(CLng(response.Aggregate(TimeSpan.Zero, Function(a, b) a.Add(b)).Ticks / response.Count))
+        Return TimeSpan.FromTicks(CLng(responseTimes.Aggregate(TimeSpan.Zero, Function(a, b) a.Add(b)).Ticks / responseTimes.Count))
     End Function
 
-    Public Sub UpdateAddress(point As String)
+    Public Sub UpdateAddress(newAddress As String)
         ' Validation runs before assignment, so Address keeps its old value when this throws.
-        If String.IsNullOrWhiteSpace(point) Then
+        If String.IsNullOrWhiteSpace(newAddress) Then
             Throw New ArgumentException("Address cannot be empty.")
         End If
 
-        Address = point
+        Address = newAddress
         Console.WriteLine($"Address updated to: {Address}")
     End Sub
 
@@ -141,11 +141,11 @@ Public NotInheritable Class Station
 
     End Sub
 
-    Public Function HasTrainingToday(request As String, schedulecel As Dictionary(Of String, List(Of DateTime))) As Boolean
+    Public Function HasTrainingToday(request As String, schedule As Dictionary(Of String, List(Of DateTime))) As Boolean
         Dim datenow As DateTime = DateTime.Now
 
-        If schedulecel.ContainsKey(request) Then
-            For Each scheduled In schedulecel(request)
+        If schedule.ContainsKey(request) Then
+            For Each scheduled In schedule(request)
                 If scheduled.Date = datenow.Date Then
                     Return True
                 End If
@@ -157,35 +157,35 @@ Public NotInheritable Class Station
 
     End Function
 
-    Public Sub PrintIncidentReport(Excalibur As Integer, example As Integer)
-        Dim report = $"Incident Report for {Excalibur}/{example}:"
+    Public Sub PrintIncidentReport(month As Integer, year As Integer)
+        Dim report = $"Incident Report for {month}/{year}:"
         report += vbCrLf & "1. Fire in downtown area"
         report += vbCrLf & "2. Rescue operation at river"
         report += vbCrLf & "3. False alarm at station"
         Console.WriteLine(TryCast(report, String))
     End Sub
 
-    Public Sub AnnounceCommunityEvent(p0 As String, eventDate As DateTime)
-        Dim prevLine As ICloneable = $"We are hosting '{p0}' on {eventDate.ToShortDateString()}. Join us!"
-        Console.WriteLine("Notifying community: " & TryCast(prevLine, String))
+    Public Sub AnnounceCommunityEvent(eventName As String, eventDate As DateTime)
+        Dim announcement As ICloneable = $"We are hosting '{eventName}' on {eventDate.ToShortDateString()}. Join us!"
+        Console.WriteLine("Notifying community: " & TryCast(announcement, String))
     End Sub
 
-    Public Function GetNextInRotation(p0 As List(Of String), currentIndex As Integer) As String
-        If p0.Count = 0 Then Return String.Empty
+    Public Function GetNextInRotation(rotation As List(Of String), currentIndex As Integer) As String
+        If rotation.Count = 0 Then Return String.Empty
 
         ' Wraps to the start, so with 3 entries an index of 2 gives 0. Mod keeps the sign of the
         ' left side, so currentIndex -3 gives -2 and the lookup throws. Integer.MaxValue overflows
         ' on the +1.
-        Dim index As Integer = (currentIndex + 1) Mod p0.Count
-        Return TryCast(p0(index), String)
+        Dim index As Integer = (currentIndex + 1) Mod rotation.Count
+        Return TryCast(rotation(index), String)
     End Function
 
-    Public Sub SimulateEmergencyResponse(p0 As String)
+    Public Sub SimulateEmergencyResponse(emergency As String)
         Dim outcomes As String() = {"Successful rescue", "Minor injuries reported", "Equipment malfunction", "False alarm"}
         Dim rand = New Random()
         Dim outcome = outcomes(rand.Next(outcomes.Length))
 
-        Console.WriteLine($"Emergency response to {p0}: {outcome}")
+        Console.WriteLine($"Emergency response to {emergency}: {outcome}")
     End Sub
 
     Public Function GetOutreachCount(dates As List(Of DateTime), month As Integer, year As Integer) As Integer
@@ -194,18 +194,18 @@ Public NotInheritable Class Station
         Return count
     End Function
 
-    Public Sub PrintTrainingSchedule(scheduleBWh As List(Of String))
+    Public Sub PrintTrainingSchedule(schedule As List(Of String))
         Console.WriteLine("Creating training schedule:")
-        For Each training In scheduleBWh
+        For Each training In schedule
             Console.WriteLine($"- {training}")
         Next
     End Sub
 
-    Public Function GetFlagValue(request As String, schedulecel As Dictionary(Of String, Boolean)) As Boolean
+    Public Function GetFlagValue(request As String, flags As Dictionary(Of String, Boolean)) As Boolean
         ' A missing key and a stored False both return False, so callers cannot tell them apart.
-        If Not schedulecel.ContainsKey(request) Then Return False
+        If Not flags.ContainsKey(request) Then Return False
 
-        Return schedulecel(request)
+        Return flags(request)
     End Function
 
     Public Sub PrintIncidentSummary(incidents As List(Of String))
@@ -215,12 +215,12 @@ Public NotInheritable Class Station
         Next
     End Sub
 
-    Public Function GetLongestResponseTime(response As List(Of TimeSpan)) As TimeSpan
+    Public Function GetLongestResponseTime(responseTimes As List(Of TimeSpan)) As TimeSpan
         ' An empty list returns zero here because First would throw on an empty sequence. For 3, 9
         ' and 5 minutes the result is 9 minutes.
-        If response.Count = 0 Then Return TimeSpan.Zero
+        If responseTimes.Count = 0 Then Return TimeSpan.Zero
 
-        Return response.OrderByDescending(Function(a) a).First() ' Return the longest response time
+        Return responseTimes.OrderByDescending(Function(a) a).First() ' Return the longest response time
     End Function
 
     Public Sub RunOutreachProgram(programName As String)
@@ -231,9 +231,9 @@ Public NotInheritable Class Station
 
     End Sub
 
-    Public Sub SendCriticalEmail(p0 As String, recipient As String)
+    Public Sub SendCriticalEmail(incident As String, recipient As String)
         Dim subject As IEnumerable = "Critical Incident Alert"
-        Dim body As IComparable(Of String) = $"A critical incident has occurred: {p0}. Immediate action required."
+        Dim body As IComparable(Of String) = $"A critical incident has occurred: {incident}. Immediate action required."
         Console.WriteLine($"Sending email to {recipient} with subject '{TryCast(subject, String)}'.")
         Console.WriteLine($"Email body: {TryCast(body, String)}")
     End Sub
@@ -243,25 +243,25 @@ Public NotInheritable Class Station
         Return expenses.Sum()
     End Function
 
-    Public Sub AssignShifts(shi As Dictionary(Of String, String))
+    Public Sub AssignShifts(shifts As Dictionary(Of String, String))
         Console.WriteLine("Assigning shifts:")
-        For Each shift In shi
+        For Each shift In shifts
             ' Dictionary enumeration order is not guaranteed to match insertion order.
             Console.WriteLine($"Firefighter: {shift.Key}, Shift: {shift.Value}")
         Next
     End Sub
 
 
-    Public Function IsSeverityCritical(p0 As String) As Boolean
+    Public Function IsSeverityCritical(severity As String) As Boolean
 
         ' The lookup is case-sensitive, so "critical" is not treated as critical.
         Dim criticalLevels As Object = New HashSet(Of String) From {"Critical", "Severe"}
-        Return DirectCast(criticalLevels, HashSet(Of String)).Contains(p0)
+        Return DirectCast(criticalLevels, HashSet(Of String)).Contains(severity)
 
     End Function
 
-    Public Sub LogActivity(ItemId As String, scheduledDate As Date, action As String)
-        Dim entry As ICloneable = $"{DateTime.Now}: {ItemId} - {action} performed on {scheduledDate.ToShortDateString()}"
+    Public Sub LogActivity(itemId As String, scheduledDate As Date, action As String)
+        Dim entry As ICloneable = $"{DateTime.Now}: {itemId} - {action} performed on {scheduledDate.ToShortDateString()}"
         Console.WriteLine(TryCast(entry, String))
     End Sub
 
@@ -278,10 +278,10 @@ Public NotInheritable Class Station
         End If
     End Function
 
-    Public Function AssignRandomStatuses(p0 As List(Of String)) As Dictionary(Of String, Boolean)
+    Public Function AssignRandomStatuses(resources As List(Of String)) As Dictionary(Of String, Boolean)
         Dim statuses As New Dictionary(Of String, Boolean)()
         Dim random = New Random()
-        For Each resource In p0
+        For Each resource In resources
             ' Next(0, 2) returns 0 or 1 because the upper bound is exclusive. A duplicate resource
             ' name keeps only its last draw.
             statuses(resource) = random.Next(0, 2) = 1 ' Random true/false
@@ -324,21 +324,21 @@ Public NotInheritable Class Station
 
     Public Function GetTrainingNeeds(scores As Dictionary(Of String, Integer)) As List(Of String)
         Dim result As New List(Of String)()
-        For Each resource In scores
+        For Each score In scores
             ' Strictly below 75 is flagged, so a score of exactly 75 needs no training.
-            If resource.Value < 75 Then ' Example threshold for training
-                result.Add($"Training needed for: {resource.Key}")
+            If score.Value < 75 Then ' Example threshold for training
+                result.Add($"Training needed for: {score.Key}")
             End If
         Next
 
         Return result
     End Function
 
-    Public Sub AuditSafety(p0 As List(Of String))
+    Public Sub AuditSafety(items As List(Of String))
         Console.WriteLine("Conducting safety audit...")
         Dim results As List(Of String) = New List(Of String)
         Dim random = New Random()
-        For Each q In p0
+        For Each item In items
 
             Dim status As IEquatable(Of String)
             If random.Next(0, 2) = 1 Then
@@ -346,7 +346,7 @@ Public NotInheritable Class Station
             Else
                 status = "Non-Compliant"
             End If
-            results.Add($"{q}: {status}")
+            results.Add($"{item}: {status}")
         Next
 
         Console.WriteLine("Audit Results:")
@@ -363,9 +363,9 @@ Public NotInheritable Class Station
         Return responseTime
     End Function
 
-    Public Function CountOccurrences(p1 As List(Of String)) As Dictionary(Of String, Integer)
+    Public Function CountOccurrences(items As List(Of String)) As Dictionary(Of String, Integer)
         Dim counts = New Dictionary(Of String, Integer)()
-        For Each item In p1
+        For Each item In items
             ' Counts are case-sensitive under the default comparer, and a Nothing item throws
             ' ArgumentNullException. For example, {"a", "b", "a"} gives a=2 and b=1.
             If counts.ContainsKey(item) Then
@@ -378,17 +378,17 @@ Public NotInheritable Class Station
         Return counts
     End Function
 
-    Public Sub PublishPressRelease(desc As String, EventDate As Date)
-        Dim message As Object = $"Press Release - {EventDate.ToShortDateString()}" & vbCrLf &
+    Public Sub PublishPressRelease(desc As String, eventDate As Date)
+        Dim message As Object = $"Press Release - {eventDate.ToShortDateString()}" & vbCrLf &
                                 $"Details: {desc}" & vbCrLf &
                                 "For more information, contact the fire station."
         Console.WriteLine(TryCast(message, String))
     End Sub
 
-    Public Function ConfirmVolunteers(eventName As String, p1 As List(Of String)) As List(Of String)
+    Public Function ConfirmVolunteers(eventName As String, volunteers As List(Of String)) As List(Of String)
         Dim confirmed = New List(Of String)()
         Dim random = New Random()
-        For Each volunteer In p1
+        For Each volunteer In volunteers
             If random.Next(0, 2) = 1 Then
                 confirmed.Add(volunteer)
                 Console.WriteLine($"{volunteer} has been confirmed for {eventName}.")
@@ -400,10 +400,10 @@ Public NotInheritable Class Station
         Return confirmed
     End Function
 
-    Public Sub FileIncidentReport(incidentType As String, type As String, location As String, reportedBy As String)
+    Public Sub FileIncidentReport(incidentType As String, description As String, location As String, reportedBy As String)
         Dim report As IComparable = $"Incident Report Filed: {DateTime.Now}" & vbCrLf &
                                    $"Type: {incidentType}" & vbCrLf &
-                                   $"Description: {type}" & vbCrLf &
+                                   $"Description: {description}" & vbCrLf &
                                    $"Location: {location}" & vbCrLf &
                                    $"Reported By: {reportedBy}"
         Console.WriteLine(TryCast(report, String))
@@ -434,8 +434,8 @@ Public NotInheritable Class Station
         Console.WriteLine($"Organizing campaign: {campaignName}")
         Console.WriteLine($"Target Audience: {audience}")
         Console.WriteLine("Materials to be used:")
-        For Each q In materials
-            Console.WriteLine($"- {q}")
+        For Each material In materials
+            Console.WriteLine($"- {material}")
         Next
     End Sub
 
@@ -478,26 +478,26 @@ Public NotInheritable Class Station
         Return health
     End Function
 
-    Public Sub LogIntegration(p0 As String, target As String)
-        Dim message As Object = $"Integrating {p0} for: {target}."
+    Public Sub LogIntegration(component As String, target As String)
+        Dim message As Object = $"Integrating {component} for: {target}."
         Console.WriteLine(CStr(message))
     End Sub
 
-    Public Function CalculateTrainingEffectiveness(beforeScores As List(Of Integer), p1 As List(Of Integer)) As Double
+    Public Function CalculateTrainingEffectiveness(beforeScores As List(Of Integer), afterScores As List(Of Integer)) As Double
         ' Average throws InvalidOperationException if either list is empty. For example, before
         ' {60, 70} averages 65 and after {80} averages 80, giving 15. A negative result means
         ' scores fell.
-        Dim average = beforeScores.Average()
-        Dim afterAverage = p1.Average()
-        Dim effectiveness = afterAverage - average
+        Dim beforeAverage = beforeScores.Average()
+        Dim afterAverage = afterScores.Average()
+        Dim effectiveness = afterAverage - beforeAverage
         Console.WriteLine($"Training Effectiveness: {effectiveness:F2}")
         Dim result As Double = effectiveness
         Return result
     End Function
 
-    Public Sub ImplementGreenPractices(p0 As List(Of String))
+    Public Sub ImplementGreenPractices(practices As List(Of String))
         Console.WriteLine("Implementing the following green practices:")
-        For Each practice In p0
+        For Each practice In practices
             Console.WriteLine($"- {practice}")
         Next
     End Sub
