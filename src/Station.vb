@@ -88,7 +88,7 @@ Public NotInheritable Class Station
         ' ToShortDateString follows the current culture, so the printed date layout changes
         ' between machines.
         Dim message = $"Scheduling maintenance for {equipment} on {maintenanceDate.ToShortDateString()}"
-        Console.WriteLine(TryCast(message, String))
+        Console.WriteLine(message)
     End Sub
 
     Public Async Function GetMonthlyReportAsync() As Task(Of String)
@@ -102,9 +102,9 @@ Public NotInheritable Class Station
     Public Sub LogAlert(message As String)
         ' The format is fixed and uses 24-hour time, so these alert lines sort by time as text,
         ' unlike the culture-dependent dates elsewhere.
-        Dim timestamp As IConvertible = DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss")
-        Dim alert = $"[{TryCast(timestamp, String)}] ALERT: {message}"
-        Console.WriteLine(TryCast(alert, String))
+        Dim timestamp = DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss")
+        Dim alert = $"[{timestamp}] ALERT: {message}"
+        Console.WriteLine(alert)
     End Sub
 
     Public Function CalculateAverageResponseTime(responseTimes As List(Of TimeSpan)) As TimeSpan
@@ -162,12 +162,12 @@ Public NotInheritable Class Station
         report += vbCrLf & "1. Fire in downtown area"
         report += vbCrLf & "2. Rescue operation at river"
         report += vbCrLf & "3. False alarm at station"
-        Console.WriteLine(TryCast(report, String))
+        Console.WriteLine(report)
     End Sub
 
     Public Sub AnnounceCommunityEvent(eventName As String, eventDate As DateTime)
-        Dim announcement As ICloneable = $"We are hosting '{eventName}' on {eventDate.ToShortDateString()}. Join us!"
-        Console.WriteLine("Notifying community: " & TryCast(announcement, String))
+        Dim announcement = $"We are hosting '{eventName}' on {eventDate.ToShortDateString()}. Join us!"
+        Console.WriteLine("Notifying community: " & announcement)
     End Sub
 
     Public Function GetNextInRotation(rotation As List(Of String), currentIndex As Integer) As String
@@ -177,7 +177,7 @@ Public NotInheritable Class Station
         ' left side, so currentIndex -3 gives -2 and the lookup throws. Integer.MaxValue overflows
         ' on the +1.
         Dim index As Integer = (currentIndex + 1) Mod rotation.Count
-        Return TryCast(rotation(index), String)
+        Return rotation(index)
     End Function
 
     Public Sub SimulateEmergencyResponse(emergency As String)
@@ -226,16 +226,16 @@ Public NotInheritable Class Station
     Public Sub RunOutreachProgram(programName As String)
 
         Console.WriteLine($"Conducting outreach program: {programName}")
-        Dim feedback As IConvertible = "Community feedback collected successfully."
-        Console.WriteLine(TryCast(feedback, String))
+        Dim feedback = "Community feedback collected successfully."
+        Console.WriteLine(feedback)
 
     End Sub
 
     Public Sub SendCriticalEmail(incident As String, recipient As String)
-        Dim subject As IEnumerable = "Critical Incident Alert"
-        Dim body As IComparable(Of String) = $"A critical incident has occurred: {incident}. Immediate action required."
-        Console.WriteLine($"Sending email to {recipient} with subject '{TryCast(subject, String)}'.")
-        Console.WriteLine($"Email body: {TryCast(body, String)}")
+        Dim subject = "Critical Incident Alert"
+        Dim body = $"A critical incident has occurred: {incident}. Immediate action required."
+        Console.WriteLine($"Sending email to {recipient} with subject '{subject}'.")
+        Console.WriteLine($"Email body: {body}")
     End Sub
 
     Public Function GetTotalExpenses(expenses As List(Of Decimal)) As Decimal
@@ -255,26 +255,24 @@ Public NotInheritable Class Station
     Public Function IsSeverityCritical(severity As String) As Boolean
 
         ' The lookup is case-sensitive, so "critical" is not treated as critical.
-        Dim criticalLevels As Object = New HashSet(Of String) From {"Critical", "Severe"}
-        Return DirectCast(criticalLevels, HashSet(Of String)).Contains(severity)
+        Dim criticalLevels = New HashSet(Of String) From {"Critical", "Severe"}
+        Return criticalLevels.Contains(severity)
 
     End Function
 
     Public Sub LogActivity(itemId As String, scheduledDate As Date, action As String)
-        Dim entry As ICloneable = $"{DateTime.Now}: {itemId} - {action} performed on {scheduledDate.ToShortDateString()}"
-        Console.WriteLine(TryCast(entry, String))
+        Dim entry = $"{DateTime.Now}: {itemId} - {action} performed on {scheduledDate.ToShortDateString()}"
+        Console.WriteLine(entry)
     End Sub
 
     Public Function GetLatestIncidentReport(incidentReports As List(Of String)) As String
         ' An empty list returns a message string rather than Nothing, so callers cannot tell it
         ' from a report with the same text.
         If incidentReports.Count = 0 Then
-            Dim emptyMessage As ICloneable = "No incident reports available."
-            Return TryCast(emptyMessage, String)
+            Return "No incident reports available."
         Else
             ' "Latest" means last in list order, not by any date in the text.
-            Dim latest As ICloneable = incidentReports.Last()
-            Return TryCast(latest, String)
+            Return incidentReports.Last()
         End If
     End Function
 
@@ -340,7 +338,7 @@ Public NotInheritable Class Station
         Dim random = New Random()
         For Each item In items
 
-            Dim status As IEquatable(Of String)
+            Dim status As String
             If random.Next(0, 2) = 1 Then
                 status = "Compliant"
             Else
@@ -358,7 +356,7 @@ Public NotInheritable Class Station
     Public Function SimulateResponseTime(location As String) As TimeSpan
         Dim random = New Random()
         ' The upper bound is exclusive, so the time is a whole number of minutes from 1 to 14.
-        Dim responseTime = TimeSpan.FromMinutes(CDbl(random.Next(1, 15)))
+        Dim responseTime = TimeSpan.FromMinutes(random.Next(1, 15))
         Console.WriteLine($"Simulated response time for {location}: {responseTime.TotalMinutes} minutes")
         Return responseTime
     End Function
@@ -379,10 +377,10 @@ Public NotInheritable Class Station
     End Function
 
     Public Sub PublishPressRelease(desc As String, eventDate As Date)
-        Dim message As Object = $"Press Release - {eventDate.ToShortDateString()}" & vbCrLf &
+        Dim message = $"Press Release - {eventDate.ToShortDateString()}" & vbCrLf &
                                 $"Details: {desc}" & vbCrLf &
                                 "For more information, contact the fire station."
-        Console.WriteLine(TryCast(message, String))
+        Console.WriteLine(message)
     End Sub
 
     Public Function ConfirmVolunteers(eventName As String, volunteers As List(Of String)) As List(Of String)
@@ -401,12 +399,12 @@ Public NotInheritable Class Station
     End Function
 
     Public Sub FileIncidentReport(incidentType As String, description As String, location As String, reportedBy As String)
-        Dim report As IComparable = $"Incident Report Filed: {DateTime.Now}" & vbCrLf &
+        Dim report = $"Incident Report Filed: {DateTime.Now}" & vbCrLf &
                                    $"Type: {incidentType}" & vbCrLf &
                                    $"Description: {description}" & vbCrLf &
                                    $"Location: {location}" & vbCrLf &
                                    $"Reported By: {reportedBy}"
-        Console.WriteLine(TryCast(report, String))
+        Console.WriteLine(report)
     End Sub
 
     ''' <summary>
@@ -462,9 +460,9 @@ Public NotInheritable Class Station
         ' An empty list reports 0.00. F2 rounds to two places and uses the current culture's
         ' decimal separator after the literal "$".
         Dim totalExpenses As Decimal = expenses.Sum()
-        Dim report As IEquatable(Of String) = $"Financial Report for {period}:" & vbCrLf &
+        Dim report = $"Financial Report for {period}:" & vbCrLf &
                                  $"Total Expenses: ${totalExpenses:F2}"
-        Console.WriteLine(TryCast(report, String))
+        Console.WriteLine(report)
     End Sub
 
     Public Function EvaluateBudgetHealth(budgets As Dictionary(Of String, Decimal)) As Dictionary(Of String, String)
@@ -479,8 +477,8 @@ Public NotInheritable Class Station
     End Function
 
     Public Sub LogIntegration(component As String, target As String)
-        Dim message As Object = $"Integrating {component} for: {target}."
-        Console.WriteLine(CStr(message))
+        Dim message = $"Integrating {component} for: {target}."
+        Console.WriteLine(message)
     End Sub
 
     Public Function CalculateTrainingEffectiveness(beforeScores As List(Of Integer), afterScores As List(Of Integer)) As Double
@@ -491,8 +489,7 @@ Public NotInheritable Class Station
         Dim afterAverage = afterScores.Average()
         Dim effectiveness = afterAverage - beforeAverage
         Console.WriteLine($"Training Effectiveness: {effectiveness:F2}")
-        Dim result As Double = effectiveness
-        Return result
+        Return effectiveness
     End Function
 
     Public Sub ImplementGreenPractices(practices As List(Of String))
