@@ -309,8 +309,8 @@ Public NotInheritable Class Station
         Next
     End Sub
 
-    Public Sub EscalateIncident(incidentId As Integer, p1 As String)
-        Console.WriteLine($"Incident ID: {incidentId} has been escalated. Reason: {p1}")
+    Public Sub EscalateIncident(incidentId As Integer, reason As String)
+        Console.WriteLine($"Incident ID: {incidentId} has been escalated. Reason: {reason}")
     End Sub
 
     Public Sub CollectFeedback(eventName As String, feedbackList As List(Of String))
